@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" CodeFile="BloodBankBulkSale.aspx.vb" Inherits="BloodBank_BloodBankBulkSale" %>
+<%@ Page Language="VB" AutoEventWireup="false" CodeBehind="BloodBankBulkSale.aspx.vb" Inherits="BloodBank_BloodBankBulkSale" %>
 
 <!DOCTYPE html PUBLIC "-//W3C//DTD XHTML 1.0 Transitional//EN" "http://www.w3.org/TR/xhtml1/DTD/xhtml1-transitional.dtd">
 <html xmlns="http://www.w3.org/1999/xhtml">
@@ -193,22 +193,62 @@
         }
 
         $(document).ready(function () {
+            NewCal();
+            Sys.WebForms.PageRequestManager.getInstance().add_endRequest(updateVisibility);
+            $(document).on('click', '#<%=chkBillNo.ClientID%>', updateVisibility);
+
+            $(document).on('change', '#<%=txtLabTech.ClientID%>', function () {
+                CallPageMethod('GetLabTech', { text: this.value }, function (r, found) {
+                    if (found) $('#<%=txtLabTech.ClientID%>').val(r.name);
+                    $('#<%=hidLabTech.ClientID%>').val(found ? r.code : '');
+                });
+            });
+
+            $(document).on('change', '#<%=txtSupplier.ClientID%>', function () {
+                CallPageMethod('GetSupplier', { text: this.value }, function (r, found) {
+                    if (found) $('#<%=txtSupplier.ClientID%>').val(r.name);
+                    $('#<%=hidSupplier.ClientID%>').val(found ? r.code : '');
+                    SetPosted('#<%=txtSupplerAddress.ClientID%>', found ? r.address : '');
+                    SetPosted('#<%=txtMobPhone.ClientID%>', found ? r.mobile : '');
+                });
+            });
+
+            $(document).on('change', '#<%=txtBillNo.ClientID%>, #<%=txtBillDate.ClientID%>', function () {
+                var billNo = $('#<%=txtBillNo.ClientID%>').val(), billDate = $('#<%=txtBillDate.ClientID%>').val();
+                if (billNo == '' || billDate == '') return;
+                CallPageMethod('GetBillDetails', { bmno: billNo, billdate: billDate }, function (r, found) {
+                    if (found) $('#<%=txtBillNo.ClientID%>').val(r.bmno);
+                    $('#<%=hdnBmcSlno.ClientID%>').val(found ? r.bmcslno : '');
+                    $('#<%=lblPatDet.ClientID%>').text(found ? r.patdetails : '');
+                });
+            });
+
+            $(document).on('change', "[id$='_txtFooterBagNo']", function () {
+                CallPageMethod('GetBagDetails', { bagno: this.value }, function (r, found) {
+                    $("[id$='_hidFooterBagNo']").val(found ? r.bagno : '');
+                    SetPosted("[id$='_txtFooterType']", found ? r.type : '');
+                    SetPosted("[id$='_txtFooterExpDate']", found ? r.expdate : '');
+                    SetPosted("[id$='_txtFooterVolume']", found ? r.volume : '');
+                    SetPosted("[id$='_txtFooterDaystoexp']", found ? r.expdays : '');
+                });
+            });
+
             $('#<%=btSearch.ClientID%>').click(function () {
                 SearchData();
             });
 
-            $('#<%=CloseButton.ClientID%>').click(function () {
+            $(document).on('click', '#<%=CloseButton.ClientID%>', function () {
                 CheckClose();
             });
 
             //--- save button click ---
-            $('#<%=btSave.ClientID%>').click(function () {
+            $(document).on('click', '#<%=btSave.ClientID%>', function () {
                 if (ValidateFields() != "Validated") {
-                    return;
+                    return false;
                 }
-                if (($('#<%=txtFooterBagNo.ClientID%>').val().replace(/^\s+|\s+$/g, "") != "") || ($('#<%=txtFooterType.ClientID%>').val().replace(/^\s+|\s+$/g, "") != "") || ($('#<%=txtFooterExpDate.ClientID%>').val().replace(/^\s+|\s+$/g, "") != "") || ($('#<%=txtFooterVolume.ClientID%>').val().replace(/^\s+|\s+$/g, "") != "") || ($('#<%=txtFooterDaystoexp.ClientID%>').val().replace(/^\s+|\s+$/g, "") != "")) {
+                if (($("[id$='_txtFooterBagNo']").val().replace(/^\s+|\s+$/g, "") != "") || ($("[id$='_txtFooterType']").val().replace(/^\s+|\s+$/g, "") != "") || ($("[id$='_txtFooterExpDate']").val().replace(/^\s+|\s+$/g, "") != "") || ($("[id$='_txtFooterVolume']").val().replace(/^\s+|\s+$/g, "") != "") || ($("[id$='_txtFooterDaystoexp']").val().replace(/^\s+|\s+$/g, "") != "")) {
                     alert("Please add/remove cleared items");
-                    return
+                    return false
                 }
 
 
@@ -216,8 +256,6 @@
                 //---for repeater validation
                 RptDetFields.push('~~' + '~~' + '~~' + '~~' + '~~' + '~~' + '~~' + '~~' + '~~' + '~~' + '~~' + '~~' + 'hidSaved~')
 
-                if (IterateForm(document.getElementById('<%= RptItemDetails.ClientID%>'), RptDetFields) == "False")
-                    return;
                 var Structure = new Array();
 
                 var dtltabToinsert = $('#hiddocode').val();
@@ -241,14 +279,13 @@
                 if ($('#<%=chkBillNo.UniqueID%>')[0].checked == true) {
                     if ($('#<%=txtBillNo.ClientID%>').val().replace(/^\s+|\s+$/g, "") == "" || $('#<%=txtBillDate.ClientID%>').val().replace(/^\s+|\s+$/g, "") == "") {
                         alert("Please enter all values in bill no and bill date");
-                        return
+                        return false
                     }
                 }
                 StDetstr = "";
                 StrSaved = "";
                 StDetstr = JSON.stringify(RptDetFields);
                 StrSaved = JSON.stringify(Structure);
-                CallServer("Bulksale" + "||" + document.getElementById('<%=hdnMode.ClientID%>').value.replace(/^\s+|\s+$/g, "") + '||' + $('#<%=ddlBlood.ClientID%>').val() + '?' + $('#<%=txtAPosUnitsSold.ClientID%>').val() + "||" + $('#<%=ddlBlood1.ClientID%>').val() + '?' + $('#<%=txtANegUnitsSold.ClientID%>').val() + "||" + $('#<%=ddlBlood2.ClientID%>').val() + '?' + $('#<%=txtBPosUnitsSold.ClientID%>').val() + "||" + $('#<%=ddlBlood3.ClientID%>').val() + '?' + $('#<%=txtBNegUnitsSold.ClientID%>').val() + "||" + $('#<%=ddlBlood4.ClientID%>').val() + '?' + $('#<%=txtABPosUnitsSold.ClientID%>').val() + "||" + $('#<%=ddlBlood5.ClientID%>').val() + '?' + $('#<%=txtABNegUnitsSold.ClientID%>').val() + "||" + $('#<%=ddlBlood6.ClientID%>').val() + '?' + $('#<%=txtOPosUnitsSold.ClientID%>').val() + "||" + $('#<%=ddlBlood7.ClientID%>').val() + '?' + $('#<%=txtONegUnitsSold.ClientID%>').val() + "||" + StrSaved + "||" + StDetstr, "");
             });
 
 
@@ -302,6 +339,50 @@
 
             return "Validated"
         }
+
+        function ShowError(kind, text) {
+            alert(kind + ": " + text);
+        }
+
+        function NewCal() {
+            $('#<%=txtEntDate.ClientID%>, #<%=txtStDate.ClientID%>, #<%=txtBillDate.ClientID%>').datetimepicker({ timepicker: false, format: 'd/m/Y', closeOnDateSelect: true });
+        }
+
+        function CheckClose() {
+            if (confirm("Do you want to close this page?")) {
+                window.close();
+            }
+        }
+
+        // Opens the sale's print view (stubs/BulkSaleReport.aspx stands in for the hospital program's report).
+        function LoadBulkDetails(slno, date, hocode) {
+            window.open('../stubs/BulkSaleReport.aspx?slno=' + encodeURIComponent(slno) + '&date=' + encodeURIComponent(date) + '&hocode=' + encodeURIComponent(hocode), '_blank');
+        }
+
+        // Bill No checked: bill no and date are entered, not the supplier; unchecked: the reverse, and the bill is cleared.
+        function updateVisibility() {
+            var billNo = $('#<%=chkBillNo.ClientID%>')[0].checked;
+            $('#<%=txtBillNo.ClientID%>, #<%=txtBillDate.ClientID%>').prop('disabled', !billNo);
+            $('#<%=txtSupplier.ClientID%>').prop('disabled', billNo);
+            if (!billNo) {
+                $('#<%=txtBillNo.ClientID%>, #<%=txtBillDate.ClientID%>, #<%=hdnBmcSlno.ClientID%>').val('');
+                $('#<%=lblPatDet.ClientID%>').text('');
+            }
+        }
+
+        // Calls a web method of this page: a Dictionary in, a Dictionary with rowCount out.
+        function CallPageMethod(name, paramData, done) {
+            $.ajax({
+                type: 'POST', url: 'BloodBankBulkSale.aspx/' + name, contentType: 'application/json; charset=utf-8', dataType: 'json',
+                data: JSON.stringify({ paramData: paramData }),
+                success: function (result) { done(result.d, result.d.rowCount > 0); }
+            });
+        }
+
+        // Fills a read-only input that the browser must post: a disabled one is not posted.
+        function SetPosted(selector, value) {
+            $(selector).val(value).prop('disabled', false).prop('readOnly', true);
+        }
     </script>
 
 </head>
@@ -312,7 +393,7 @@
   
   
        
-            <asp:UpdatePanel ID="UpdatePanel1" runat="server" style="width : 100% ;  height: 100%; box-sizing: border-box;">
+            <asp:UpdatePanel ID="UpdatePanel1" runat="server">
                 <ContentTemplate>
                        <div id="SummaryDiv" style="width: 100%;height:536px;margin-top: 36px;box-sizing: border-box;border: 1px solid lightgray;padding: 3px;" > 
                         <asp:UpdateProgress ID="divLoadMessage" runat="server">

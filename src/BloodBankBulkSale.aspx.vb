@@ -442,4 +442,39 @@ Partial Class BloodBank_BloodBankBulkSale
             Return _result
         End Try
     End Function
+
+    <WebMethod()>
+    Public Shared Function GetLabTech(paramData As Dictionary(Of String, String)) As Dictionary(Of String, String)
+        Return GetLookup(Function(bll) bll.GetLabTechnicians(paramData("text")), "code", "LTC_CODE", "name", "LTC_DESC")
+    End Function
+
+    <WebMethod()>
+    Public Shared Function GetSupplier(paramData As Dictionary(Of String, String)) As Dictionary(Of String, String)
+        Return GetLookup(Function(bll) bll.GetSuppliers(paramData("text")), "code", "SUCODE", "name", "SUPPLIERNAME", "address", "ADDRESS", "mobile", "MOBILENUM")
+    End Function
+
+    <WebMethod()>
+    Public Shared Function GetBagDetails(paramData As Dictionary(Of String, String)) As Dictionary(Of String, String)
+        Return GetLookup(Function(bll) bll.GetUnsoldBag(paramData("bagno")), "bagno", "BagNo", "type", "Type", "expdate", "ExpDate", "volume", "Volume", "expdays", "ExpDays")
+    End Function
+
+    ' The first row that the lookup finds, as key, column pairs (dates as dd/MM/yyyy), with rowCount.
+    Private Shared Function GetLookup(lookup As Func(Of BloodBankBLL, DataTable), ParamArray keyColumns() As String) As Dictionary(Of String, String)
+        Dim _result As New Dictionary(Of String, String)
+        Dim _genFunction As New GenFunction
+        Try
+            Dim _dt As DataTable = lookup(New BloodBankBLL)
+            _result.Add("rowCount", _dt.Rows.Count)
+            If _dt.Rows.Count > 0 Then
+                For i As Integer = 0 To keyColumns.Length - 2 Step 2
+                    Dim _value As Object = _dt.Rows(0).Item(keyColumns(i + 1))
+                    _result.Add(keyColumns(i), If(TypeOf _value Is Date, _genFunction.GetDateString(_value, "dd/MM/yyyy"), _value.ToString))
+                Next
+            End If
+        Catch ex As Exception
+            _genFunction.AddToLogFile("Method : GetLookup , Exception: " & ex.Message, ex, "", "")
+            _result("rowCount") = 0
+        End Try
+        Return _result
+    End Function
 End Class
