@@ -637,7 +637,6 @@
                                    </asp:Repeater>
                                </div>
                            </div>
-                    </div>
                 <div id="divBottomSave" style="bottom: 0px;">
                     <asp:Button ID="btnView" runat="server" Text="View Previous" CssClass="NewButton"
                         Style="padding: 5px; height: 35px; width: 100px;" />
@@ -655,7 +654,6 @@
                         <input type="hidden" id="hdnStatus" runat="server" value="N" />
                     </div>
 
-                            </div>
                 </ContentTemplate>
             </asp:UpdatePanel>
 
