@@ -367,6 +367,8 @@
             if (!billNo) {
                 $('#<%=txtBillNo.ClientID%>, #<%=txtBillDate.ClientID%>, #<%=hdnBmcSlno.ClientID%>').val('');
                 $('#<%=lblPatDet.ClientID%>').text('');
+            } else if ($('#<%=lblPatDet.ClientID%>').text() == '') {
+                $('#<%=txtBillNo.ClientID%>').change(); // a postback does not keep the patient details that the script filled
             }
         }
 
