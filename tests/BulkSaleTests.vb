@@ -4,8 +4,6 @@ Imports Xunit
 ' The Bulk Sale page's jobs, through the running site (site.sh test loads the seed afresh first).
 Public Class BulkSaleTests
     Private Shared ReadOnly TodayText As String = Today.ToString("dd/MM/yyyy")
-    Private ReadOnly _sale As String() = {"txtEntDate", TodayText, "txtLabTech", "Anita Joseph", "hidLabTech", "LT01",
-                                          "txtSupplier", "Red Cross Bank", "hidSupplier", "SU02", "txtRemarks", ""}
 
     ' --- Jobs 1-3: open, View Previous, Search ---
 
@@ -150,10 +148,9 @@ Public Class BulkSaleTests
                    "txtFooterExpDate", CStr(_bag("expdate")), "txtFooterVolume", CStr(_bag("volume")), "txtFooterDaystoexp", CStr(_bag("expdays")))
     End Sub
 
-    Private Function Sale(remarks As String) As String()
-        Dim _fields = CType(_sale.Clone(), String())
-        _fields(_fields.Length - 1) = remarks
-        Return _fields
+    ' A sale's form filled as the lookups fill it.
+    Private Shared Function Sale(remarks As String) As String()
+        Return {"txtEntDate", TodayText, "txtLabTech", "Anita Joseph", "hidLabTech", "LT01", "txtSupplier", "Red Cross Bank", "hidSupplier", "SU02", "txtRemarks", remarks}
     End Function
 
     Private Shared Function Query(sql As String, ParamArray values() As String) As List(Of String)
