@@ -42,14 +42,12 @@ Public Class PageSession
     End Function
 
     Public Function Value(name As String) As String
-        Dim _tag As String = InputTag(FieldName(name))
-        If _tag.StartsWith("<textarea") Then Return WebUtility.HtmlDecode(Regex.Match(_tag, ">([^<]*)<").Groups(1).Value)
-        Return WebUtility.HtmlDecode(Attribute(_tag, "value"))
+        Return TagValue(InputTag(FieldName(name)))
     End Function
 
     Public Function Values(name As String) As List(Of String)
         Return Regex.Matches(Html, "<input[^>]*name=""[^""]*\$" & Regex.Escape(name) & """[^>]*>").Cast(Of Match)().
-            Select(Function(m) WebUtility.HtmlDecode(Attribute(m.Value, "value"))).ToList()
+            Select(Function(m) TagValue(m.Value)).ToList()
     End Function
 
     Public Function CallMethod(name As String, ParamArray keyValues() As String) As Dictionary(Of String, Object)
@@ -76,13 +74,19 @@ Public Class PageSession
             If _tag.Value.Contains(" disabled=") OrElse {"submit", "image", "button"}.Contains(_type) OrElse
                (_type = "checkbox" AndAlso Not _tag.Value.Contains(" checked=")) Then Continue For
             Dim _name As String = Attribute(_tag.Value, "name")
-            If _name <> "" Then _fields(_name) = If(_type = "checkbox", "on", Value(_name))
+            If _name <> "" Then _fields(_name) = If(_type = "checkbox", "on", TagValue(_tag.Value))
         Next
         Return _fields
     End Function
 
     Private Function InputTag(name As String) As String
         Return Regex.Match(Html, "<(input|textarea)[^>]*name=""" & Regex.Escape(name) & """[^>]*>([^<]*</textarea>)?").Value
+    End Function
+
+    ' An input's value, or a text area's text.
+    Private Shared Function TagValue(tag As String) As String
+        If tag.StartsWith("<textarea") Then Return WebUtility.HtmlDecode(Regex.Match(tag, ">([^<]*)<").Groups(1).Value)
+        Return WebUtility.HtmlDecode(Attribute(tag, "value"))
     End Function
 
     Private Shared Function Attribute(tag As String, name As String) As String
