@@ -214,7 +214,7 @@ Partial Class BloodBank_BloodBankBulkSale
                     .BagItemDetails = _bulksaleDtoList
                     If .BagItemDetails.Count = 0 Then
                         _genfun.RunScript(Me, "ShowError('Warning','Please add bags');", False)
-                        CType(RptItemDetails.Items(0).FindControl("txtFooterBagNo"), HtmlInputText).Focus()
+                        CType(RptItemDetails.Controls(RptItemDetails.Controls.Count - 1).FindControl("txtFooterBagNo"), HtmlInputText).Focus()
                         Exit Sub
                     End If
 
@@ -255,6 +255,7 @@ Partial Class BloodBank_BloodBankBulkSale
             End If
         Catch ex As Exception
             _genfun.AddToLogFile("Method : " & System.Reflection.MethodInfo.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            _genfun.RunScript(Me, "ShowError('Error','Error on save');", False)
         End Try
     End Sub
 
