@@ -214,7 +214,7 @@ Partial Class BloodBank_BloodBankBulkSale
                     .BagItemDetails = _bulksaleDtoList
                     If .BagItemDetails.Count = 0 Then
                         _genfun.RunScript(Me, "ShowError('Warning','Please add bags');", False)
-                        CType(RptItemDetails.Controls(RptItemDetails.Controls.Count - 1).FindControl("txtFooterBagNo"), HtmlInputText).Focus()
+                        CType(RptItemDetails.Controls(RptItemDetails.Controls.Count - 1).Controls(0).FindControl("txtFooterBagNo"), HtmlInputText).Focus()
                         Exit Sub
                     End If
 
