@@ -56,14 +56,13 @@ Partial Class BloodBank_BloodBankBulkSale
             _dtItems.Columns.Add("ItemSlno")
             _dtItems.Columns.Add("Saved")
             _dtItems.Columns.Add("Removed")
-            Dim _genFunction As New GenFunction
 
             Select Case e.CommandName
                 Case "AddRow"
                     Dim _repCount As Integer = RptItemDetails.Controls.Count
                     Dim _ctrl As Control = RptItemDetails.Controls(_repCount - 1).Controls(0)
                     If DirectCast(_ctrl.FindControl("hidFooterBagNo"), HtmlInputHidden).Value = "" Or DirectCast(_ctrl.FindControl("txtFooterBagNo"), HtmlInputText).Value = "" Then
-                        _genFunction.RunScript(Me, "ShowError('Warning','Please select a blood bag');", False)
+                        _genfun.RunScript(Me, "ShowError('Warning','Please select a blood bag');", False)
                         CType(_ctrl.FindControl("txtFooterBagNo"), HtmlInputText).Focus()
                         Exit Sub
                     End If
@@ -74,7 +73,7 @@ Partial Class BloodBank_BloodBankBulkSale
                             _drItem("BagNo") = DirectCast(.Items(i).FindControl("hidBagNo"), HtmlInputHidden).Value
                             _drItem("Type") = DirectCast(.Items(i).FindControl("hidType"), HtmlInputHidden).Value
                             Dim _expiryDate As New Date
-                            _genFunction.ConvertToDate(DirectCast(.Items(i).FindControl("hidExpDate"), HtmlInputHidden).Value, _expiryDate, "dd/MM/yyyy")
+                            _genfun.ConvertToDate(DirectCast(.Items(i).FindControl("hidExpDate"), HtmlInputHidden).Value, _expiryDate, "dd/MM/yyyy")
                             _drItem("ExpDate") = _expiryDate
                             _drItem("Volume") = DirectCast(.Items(i).FindControl("hidVolume"), HtmlInputHidden).Value
                             _drItem("ExpDays") = DirectCast(.Items(i).FindControl("hidExpDays"), HtmlInputHidden).Value
@@ -89,7 +88,7 @@ Partial Class BloodBank_BloodBankBulkSale
                             hdnMode.Value = ""
                             _drItem = _dtItems.Select("ItemSlno='" & DirectCast(.FindControl("hidFooterItemSlno"), HtmlInputHidden).Value & "'").FirstOrDefault
                         ElseIf _dtItems.Select("BagNo='" & DirectCast(.FindControl("hidFooterBagNo"), HtmlInputHidden).Value & "'").Count <> 0 Then
-                            _genFunction.RunScript(Me, "ShowError('Warning','Bag already added');", False)
+                            _genfun.RunScript(Me, "ShowError('Warning','Bag already added');", False)
                             CType(.FindControl("txtFooterBagNo"), HtmlInputText).Focus()
                             Exit Sub
                         Else
@@ -100,7 +99,7 @@ Partial Class BloodBank_BloodBankBulkSale
                         _drItem("BagNo") = DirectCast(.FindControl("hidFooterBagNo"), HtmlInputHidden).Value
                         _drItem("Type") = CType(.FindControl("txtFooterType"), HtmlInputText).Value
                         Dim _expiryDate As New Date
-                        _genFunction.ConvertToDate(CType(.FindControl("txtFooterExpDate"), HtmlInputText).Value, _expiryDate, "dd/MM/yyyy")
+                        _genfun.ConvertToDate(CType(.FindControl("txtFooterExpDate"), HtmlInputText).Value, _expiryDate, "dd/MM/yyyy")
 
                         _drItem("ExpDate") = _expiryDate
                         _drItem("Volume") = CType(.FindControl("txtFooterVolume"), HtmlInputText).Value
@@ -141,7 +140,7 @@ Partial Class BloodBank_BloodBankBulkSale
                                 _drItem("BagNo") = DirectCast(.Items(i).FindControl("hidBagNo"), HtmlInputHidden).Value
                                 _drItem("Type") = DirectCast(.Items(i).FindControl("hidType"), HtmlInputHidden).Value
                                 Dim _expiryDate As New Date
-                                _genFunction.ConvertToDate(DirectCast(.Items(i).FindControl("hidExpDate"), HtmlInputHidden).Value, _expiryDate, "dd/MM/yyyy")
+                                _genfun.ConvertToDate(DirectCast(.Items(i).FindControl("hidExpDate"), HtmlInputHidden).Value, _expiryDate, "dd/MM/yyyy")
                                 _drItem("ExpDate") = _expiryDate
                                 _drItem("Volume") = DirectCast(.Items(i).FindControl("hidVolume"), HtmlInputHidden).Value
                                 _drItem("ExpDays") = DirectCast(.Items(i).FindControl("hidExpDays"), HtmlInputHidden).Value
@@ -221,7 +220,7 @@ Partial Class BloodBank_BloodBankBulkSale
 
 
                 End With
-                Dim _result As New Object
+                Dim _result As Object
 
                 If hidPrevSlno.Value.Trim.Length = 0 Then
                     _result = New BloodBankBLL().SaveBulkSale(_bulksaleDto, "S")
@@ -243,7 +242,6 @@ Partial Class BloodBank_BloodBankBulkSale
                         hdnBmcSlno.Value = ""
                         Dim _slNo = New BloodBankBLL().GetLastBscSlno()
                         Dim _hocode = Session("HoCode")
-                        Dim _stDate As New Date
                         _genfun.RunScript(Me, "LoadBulkDetails('" & _slNo & "','" & _genfun.GetDateString(Today.Date, "dd/MM/yyyy") & "','" & _hocode & "')", True)
                     Else
                         _genfun.RunScript(Me, "ShowError('Error','Error on save');", False)
@@ -312,8 +310,7 @@ Partial Class BloodBank_BloodBankBulkSale
 
     Protected Sub RptMasterData_ItemCommand(source As Object, e As RepeaterCommandEventArgs) Handles RptMasterData.ItemCommand
         Try
-            Dim _rscommand As String = e.CommandName
-            Select Case _rscommand
+            Select Case e.CommandName
                 Case "ViewRow"
                     Dim _command_arg As Object
                     _command_arg = e.CommandArgument
@@ -347,9 +344,7 @@ Partial Class BloodBank_BloodBankBulkSale
                                 txtBillNo.Disabled = False
                                 txtSupplier.Disabled = True
                                 If (_drs(0).Item("BMC_SLNO").ToString <> "") Then
-                                    Dim _blBll As New BloodBankBLL
-                                    Dim _dtBill As New DataTable
-                                    _dtBill = _blBll.GetBillDetails("", DateTime.Today, _drs(0).Item("BMC_SLNO").ToString)
+                                    Dim _dtBill As DataTable = blbBll.GetBillDetails("", DateTime.Today, _drs(0).Item("BMC_SLNO").ToString)
                                     If _dtBill.Rows.Count > 0 Then
                                         txtBillDate.Value = _genfun.GetDateString(_dtBill.Rows(0).Item("BMD_DATE"), "dd/MM/yyyy")
                                         Dim _patDetails As String = ""
@@ -394,7 +389,6 @@ Partial Class BloodBank_BloodBankBulkSale
                     divDetails.Visible = False
                 Case "Print"
                     Dim _command_arg As Object
-                    Dim _serviceDate As New System.DateTime
                     _command_arg = e.CommandArgument
                     Dim hdnHospitalCode = Session("HoCode")
                     hidPrevSlno.Value = _command_arg.ToString.Trim
@@ -414,7 +408,7 @@ Partial Class BloodBank_BloodBankBulkSale
         Dim _result As New Dictionary(Of String, String)
         Dim _genFunction As New GenFunction
         Dim _billdate As New DateTime
-        Dim _dtBill As New DataTable
+        Dim _dtBill As DataTable
         Dim blBll As New BloodBankBLL
         Try
             Dim _billDateText = paramData("billdate")
