@@ -19,10 +19,10 @@ Partial Class BloodBank_BloodBankBulkSale
     End Sub
 
     Private Sub LoadRepeater()
-        Dim _serviceDate As New System.DateTime
-        _genfun.ConvertToDate(txtStDate.Value, _serviceDate, "dd/MM/yyyy")
+        Dim _startDate As New System.DateTime
+        _genfun.ConvertToDate(txtStDate.Value, _startDate, "dd/MM/yyyy")
         Dim blbBll As New BloodBankBLL
-        Dim _dtList As DataTable = blbBll.GetBulkSaleList(_serviceDate, Session("HoCode"))
+        Dim _dtList As DataTable = blbBll.GetBulkSaleList(_startDate, Session("HoCode"))
         If IsNothing(_dtList) Then
             Exit Sub
         End If
@@ -315,10 +315,10 @@ Partial Class BloodBank_BloodBankBulkSale
                     Dim _command_arg As Object
                     _command_arg = e.CommandArgument
                     hidPrevSlno.Value = _command_arg.ToString.Trim
-                    Dim _serviceDate As New System.DateTime
-                    _genfun.ConvertToDate(txtStDate.Value, _serviceDate, "dd/MM/yyyy")
+                    Dim _startDate As New System.DateTime
+                    _genfun.ConvertToDate(txtStDate.Value, _startDate, "dd/MM/yyyy")
                     Dim blbBll As New BloodBankBLL
-                    Dim _dtList As DataTable = blbBll.GetBulkSaleList(_serviceDate, Session("HoCode"))
+                    Dim _dtList As DataTable = blbBll.GetBulkSaleList(_startDate, Session("HoCode"))
                     If Not IsNothing(_dtList) Then
                         Dim _distinctTable As DataTable
                         Dim _drs As DataRow()
@@ -390,9 +390,9 @@ Partial Class BloodBank_BloodBankBulkSale
                 Case "Print"
                     Dim _command_arg As Object
                     _command_arg = e.CommandArgument
-                    Dim hdnHospitalCode = Session("HoCode")
+                    Dim _hocode = Session("HoCode")
                     hidPrevSlno.Value = _command_arg.ToString.Trim
-                    _genfun.RunScript(Me, "LoadBulkDetails('" & HttpUtility.JavaScriptStringEncode(hidPrevSlno.Value) & "','" & HttpUtility.JavaScriptStringEncode(txtStDate.Value) & "','" & hdnHospitalCode & "')", True)
+                    _genfun.RunScript(Me, "LoadBulkDetails('" & HttpUtility.JavaScriptStringEncode(hidPrevSlno.Value) & "','" & HttpUtility.JavaScriptStringEncode(txtStDate.Value) & "','" & _hocode & "')", True)
             End Select
         Catch ex As Exception
             _genfun.AddToLogFile("Method : " & System.Reflection.MethodInfo.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
