@@ -562,7 +562,7 @@
                                                        Style="padding: 2px" CommandName="AddRow" class="NewButton" ToolTip="Add Item" />
                                                </td>
                                                <td style="width: 2%;">
-                                                   <asp:ImageButton ID="ImgbtnDel" runat="server" ImageUrl="~/img/Clear.png"
+                                                   <asp:ImageButton ID="ImgbtnDel" runat="server" ImageUrl="~/Img/Clear.png"
                                                        Style="padding: 2px" CommandName="ClearRow" class="NewButton" ToolTip="Clear Item" />
                                                </td>
                                            </tr>
