@@ -5,7 +5,7 @@ Imports Xunit
 Public Class BulkSaleTests
     Private Shared ReadOnly TodayText As String = Today.ToString("dd/MM/yyyy")
 
-    ' --- Jobs 1-3: open, View Previous, Search ---
+    ' --- Open, View Previous, Search ---
 
     <Fact>
     Public Sub ViewPrevious_ListsTheSalesOfTheLastYear()
@@ -26,7 +26,7 @@ Public Class BulkSaleTests
         Assert.DoesNotContain("RptMasterData$ctl01$imgView", _page.Html)
     End Sub
 
-    ' --- Jobs 6-8: lookups ---
+    ' --- Lookups ---
 
     <Fact>
     Public Sub Lookups_FindLabTechnicianSupplierBagAndBill()
@@ -49,7 +49,7 @@ Public Class BulkSaleTests
         Assert.Equal("0", _page.CallMethod("GetBillDetails", "bmno", "101", "billdate", "02/12/2026")("rowCount"))
     End Sub
 
-    ' --- Jobs 9-12: bag rows ---
+    ' --- Bag rows ---
 
     <Fact>
     Public Sub AddRow_ListsABag_AndWarnsOnNoBagOrTheSameBag()
@@ -78,7 +78,7 @@ Public Class BulkSaleTests
         Assert.Equal({"", ""}, {_page.Value("txtFooterBagNo"), _page.Value("hidFooterBagNo")})
     End Sub
 
-    ' --- Jobs 4, 5, 13, 14: save, print, reopen, update ---
+    ' --- Save, print, reopen, update ---
 
     <Fact>
     Public Sub Save_ChecksTheFormFirst()
