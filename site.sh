@@ -27,7 +27,7 @@ start() {
 SELECT 'CREATE ROLE bloodbank LOGIN PASSWORD ''bloodbank''' WHERE NOT EXISTS (SELECT 1 FROM pg_roles WHERE rolname = 'bloodbank')\gexec
 SELECT 'CREATE DATABASE bloodbank OWNER bloodbank' WHERE NOT EXISTS (SELECT 1 FROM pg_database WHERE datname = 'bloodbank')\gexec
 SQL
-    [ "$($PSQL -tAc "SELECT to_regclass('bulk_sale') IS NULL")" = f ] || $PSQL -f src/BloodBank.sql
+    [ "$($PSQL -tAc "SELECT to_regclass('bulk_sale') IS NULL")" = f ] || { $PSQL -f src/BloodBank.sql; SEEDED=1; }
     if [ ! -f "$RUN/fastcgi.pid" ]; then
         fastcgi-mono-server4 /applications=/:"$ROOT"/ /socket=tcp:127.0.0.1:$FCGI_PORT >"$RUN/fastcgi.log" 2>&1 &
         echo $! >"$RUN/fastcgi.pid"
@@ -52,7 +52,7 @@ case "${1:-}" in
         build
         trap stop EXIT
         start
-        $PSQL -f src/BloodBank.sql
+        [ -n "${SEEDED:-}" ] || $PSQL -f src/BloodBank.sql
         SITE_URL="http://127.0.0.1:$PORT" dotnet test tests/Tests.vbproj -nologo ;;
     *) echo "usage: $0 start|stop|test" >&2; exit 2 ;;
 esac
